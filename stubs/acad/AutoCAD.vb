@@ -148,7 +148,7 @@ Namespace ApplicationServices
         End Sub
 
         ''' <summary>Runs the queued strings in order: the stand-in echoes each on its command line.</summary>
-        Friend Sub RunQueue()
+        Public Sub RunQueue()
             While fila.Count > 0
                 Console.WriteLine("Command: " & fila.Dequeue().TrimEnd(ChrW(13)))
             End While
