@@ -46,7 +46,7 @@ Public Class CheckUpdateTests
     End Function
 
     Private Function InstallFile(edition As String, name As String) As String
-        Return Path.Combine(install, "C:\DomusCAD\" & edition & "\" & name)
+        Return Folder(edition) & "\" & name
     End Function
 
     <Theory>

@@ -115,12 +115,13 @@ Namespace EditorInput
                 Console.Write(options.Message & " ")
                 Dim linha As String = Console.ReadLine()
                 If String.IsNullOrWhiteSpace(linha) Then Return New PromptPointResult With {.Status = PromptStatus.Cancel}
+                Dim partes As String() = linha.Split(","c)
                 Dim c As New List(Of Double)
-                For Each parte In linha.Split(","c)
+                For Each parte In partes
                     Dim v As Double
                     If Double.TryParse(parte, NumberStyles.Float, CultureInfo.InvariantCulture, v) Then c.Add(v)
                 Next
-                If c.Count = linha.Split(","c).Length AndAlso (c.Count = 2 OrElse c.Count = 3) Then
+                If c.Count = partes.Length AndAlso (c.Count = 2 OrElse c.Count = 3) Then
                     c.Add(0)
                     Return New PromptPointResult With {.Status = PromptStatus.OK, .Value = New Geometry.Point3d(c(0), c(1), c(2))}
                 End If
