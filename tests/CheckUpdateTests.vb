@@ -11,7 +11,8 @@ Public Class CheckUpdateTests
         Return Path.Combine(install, "C:\DomusCAD\" & edition)
     End Function
 
-    ' Runs the edition's CheckUpdate, answering its question with the keys given; returns whether it asked.
+    ' Runs the edition's CheckUpdate, answering its question (and a message after it) with the keys
+    ' given, again while the window stays; returns whether it asked.
     Private Function Run(edition As String, keys As String) As Boolean
         Dim dir As String = Folder(edition)
         Directory.CreateDirectory(dir)
@@ -21,12 +22,14 @@ Public Class CheckUpdateTests
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(dir, "CheckUpdate.exe") & """") With {.UseShellExecute = False}
         info.EnvironmentVariables.Remove("MONO_IOMAP")
         Dim asked As Boolean = False
+        Dim sent As Date = Date.MinValue
         Using program As Process = Process.Start(info)
             Dim limit As Date = Now.AddSeconds(60)
             Do Until program.HasExited OrElse Now > limit
-                Dim window As String = If(asked, "", Xdotool("search --name ^Atualiza"))
+                Dim window As String = If(Now < sent.AddSeconds(3), "", Xdotool("search --name ^Atualiza"))
                 If window <> "" Then
                     asked = True
+                    sent = Now
                     Xdotool("windowfocus --sync " & window & " key " & keys)
                 End If
                 Thread.Sleep(200)
@@ -55,7 +58,8 @@ Public Class CheckUpdateTests
     <InlineData("domuscad16l", "domuscad2016/light/atualizadomuscadl.exe")>
     <InlineData("domuscad18m", "domuscad2018/atualizadomuscadm.exe")>
     <InlineData("domuscad18d", "domuscad2018/atualizadomuscadd.exe")>
-    <InlineData("domuscad18l", Nothing)>
+    <InlineData("domuscad18l", "domuscad2018/atualizadomuscadl.exe")>
+    <InlineData("domuscad17m", Nothing)>
     Public Sub EditionFolderPicksTheUpdaterThatYesEndsAcadAndDownloads(edition As String, updater As String)
         Dim acad As String = Path.Combine(install, "acad")
         Directory.CreateDirectory(install)
@@ -75,16 +79,21 @@ Public Class CheckUpdateTests
     End Sub
 
     <Fact>
-    Public Sub AsksAgainOnlyWhenTheServerHasANewerDate()
+    Public Sub AsksUntilTheUpdaterIsSavedAndAgainWhenTheServerHasANewerDate()
         Dim served As String = Path.Combine(arquivos, "domuscad2018", "atualizadomuscadd.exe")
         Dim kept As String = InstallFile("domuscad18d", "CheckUpdate.txt")
         Dim original As Date = IO.File.GetLastWriteTimeUtc(served)
         Try
             Assert.True(Run("domuscad18d", "Tab Return"))
+            ' A folder where the updater goes makes its download fail.
+            Directory.CreateDirectory(InstallFile("domuscad18d", "atualizadomuscadd.exe"))
+            Assert.True(Run("domuscad18d", "Return"))
+            Directory.Delete(InstallFile("domuscad18d", "atualizadomuscadd.exe"))
+            Assert.True(Run("domuscad18d", "Return"))
             Assert.Equal(IO.File.GetLastWriteTime(served), CDate(IO.File.ReadAllText(kept)))
-            Assert.False(Run("domuscad18d", "Tab Return"))
+            Assert.False(Run("domuscad18d", "Return"))
             IO.File.SetLastWriteTimeUtc(served, original.AddDays(3))
-            Assert.True(Run("domuscad18d", "Tab Return"))
+            Assert.True(Run("domuscad18d", "Return"))
             Assert.Equal(IO.File.GetLastWriteTime(served), CDate(IO.File.ReadAllText(kept)))
         Finally
             IO.File.SetLastWriteTimeUtc(served, original)

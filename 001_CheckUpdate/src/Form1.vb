@@ -28,15 +28,9 @@ Public Class Form1
                 objReader.Close()
                 If FileDateWr > FileDateRd Then
                     checkDate = True
-                    Dim objWriter = New StreamWriter(MyApp)
-                    objWriter.WriteLine(FileDateWr)
-                    objWriter.Close()
                 End If
             Else
                 checkDate = True
-                Dim objWriter = New StreamWriter(MyApp)
-                objWriter.WriteLine(Version)
-                objWriter.Close()
             End If
         Catch ex As Exception
             MsgBox("Erro ao ler data do arquivo!", MsgBoxStyle.Critical)
@@ -62,6 +56,8 @@ Public Class Form1
                 strVersion = "marceneiro18"
             ElseIf LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad18d" Then
                 strVersion = "design18"
+            ElseIf LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad18l" Then
+                strVersion = "light18"
             End If
         End If
 
@@ -131,7 +127,11 @@ Public Class Form1
                         Dim myForm As New FrmDownload
                         myForm.NomeArquivo = updateServer
                         myForm.LocalSave = My.Application.Info.DirectoryPath & "\" & appName
-                        myForm.Download()
+                        If myForm.Download() Then
+                            Dim objWriter = New StreamWriter(MyApp)
+                            objWriter.WriteLine(DateFile)
+                            objWriter.Close()
+                        End If
                     Else
                         Exit Sub
                     End If

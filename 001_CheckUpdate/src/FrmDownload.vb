@@ -6,10 +6,11 @@ Public Class FrmDownload
     Public LocalSave As String
     Private WithEvents MyWebClient As New WebClient
 
-    ' ShowDialog returns only when the download has ended, since Form1 disposes itself right after.
-    Public Sub Download()
-        Me.ShowDialog()
-    End Sub
+    ' ShowDialog returns only when the download has ended, since Form1 disposes itself right after;
+    ' True when the file was saved.
+    Public Function Download() As Boolean
+        Return Me.ShowDialog() = DialogResult.OK
+    End Function
 
     Private Sub FrmDownload_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         MyWebClient.DownloadFileAsync(New Uri(NomeArquivo), LocalSave)
@@ -23,6 +24,6 @@ Public Class FrmDownload
         If e.Error IsNot Nothing Then
             MsgBox("Erro ao baixar a atualização!", MsgBoxStyle.Critical, "Atualização do QuanetroCAD")
         End If
-        Me.Close()
+        Me.DialogResult = If(e.Error Is Nothing, DialogResult.OK, DialogResult.Abort)
     End Sub
 End Class
