@@ -13,15 +13,23 @@ Public Class FennoVanTests
     End Sub
 
     <Theory>
-    <InlineData("10,20", "Command: pb|Command: _filedia|Command: 0|Command: _importskp|Command: C:\m.skp|Command: 10,20,0|Command: _filedia|Command: 1 |Command: ")>
+    <InlineData("10.5,20", "Command: pb|Command: _filedia|Command: 0|Command: _importskp|Command: C:\m.skp|Command: 10.5,20,0|Command: _filedia|Command: 1 |Command: ")>
     <InlineData("", "Command: pb")>
     Public Sub InsertSkpQueuesTheImportAtThePickedPoint(point As String, queued As String)
         Dim boxes As Integer
-        Dim output As String = Answer(
-            Sub()
-                AcessoriosCommands.InsertSkp("C:\m.skp")
-                Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.RunQueue()
-            End Sub, point & vbLf, Nothing, boxes)
+        Dim culture As Globalization.CultureInfo = Globalization.CultureInfo.CurrentCulture
+        Dim output As String
+        ' A user's culture with a decimal comma.
+        Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo("pt-BR")
+        Try
+            output = Answer(
+                Sub()
+                    AcessoriosCommands.InsertSkp("C:\m.skp")
+                    Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.RunQueue()
+                End Sub, point & vbLf, Nothing, boxes)
+        Finally
+            Globalization.CultureInfo.CurrentCulture = culture
+        End Try
         Assert.StartsWith("(setq aceskp ""C:\m.skp"")", output)
         Assert.Equal(queued, String.Join("|", Regex.Matches(output, "Command: [^\r\n]*").Cast(Of Match)().Select(Function(m) m.Value)))
         Assert.Equal(1, boxes)

@@ -41,14 +41,15 @@ Public Class AcessoriosCommands
     ''' the integer status from acedPutSym is not checked.
     ''' </summary>
     Public Shared Sub EscreveVar(Variavel As String, Valor As String)
-        Dim rb As New ResultBuffer
-        Try
-            rb.Add(New TypedValue(RTSTR, Valor))
-            AcadPutSym(Variavel, rb)
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
-            MsgBox("Não foi possivel gravar a variavel " & Variavel, MsgBoxStyle.Critical)
-            Exit Sub
-        End Try
+        Using rb As New ResultBuffer
+            Try
+                rb.Add(New TypedValue(RTSTR, Valor))
+                AcadPutSym(Variavel, rb)
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                MsgBox("Não foi possivel gravar a variavel " & Variavel, MsgBoxStyle.Critical)
+                Exit Sub
+            End Try
+        End Using
     End Sub
     Public Shared Sub InsertSkp(arquivo As String)
 
@@ -84,7 +85,9 @@ Public Class AcessoriosCommands
                 doc.SendStringToExecute(arquivo & vbCr, True, False, False)
                 ' Z is always sent as 0, so the model lands on the XY plane of the current
                 ' coordinate system whatever elevation the pick had.
-                doc.SendStringToExecute(Ponto.Value.X & "," & Ponto.Value.Y & "," & 0 & vbCr, True, False, False)
+                ' The coordinates are written with a decimal point whatever the culture, since a
+                ' decimal comma would read as the separator between them.
+                doc.SendStringToExecute(Ponto.Value.X.ToString(Globalization.CultureInfo.InvariantCulture) & "," & Ponto.Value.Y.ToString(Globalization.CultureInfo.InvariantCulture) & "," & 0 & vbCr, True, False, False)
                 doc.SendStringToExecute("_filedia" & vbCr, True, False, False)
                 doc.SendStringToExecute("1 " & vbCr, True, False, False)
                 doc.SendStringToExecute(vbCr, True, False, False)

@@ -43,7 +43,9 @@ Namespace DatabaseServices
     End Class
 
     Public Class ResultBuffer
+        Implements IDisposable
         Private ReadOnly valores As New List(Of TypedValue)
+        Private ReadOnly alocados As New List(Of IntPtr)
 
         Public Sub Add(value As TypedValue)
             valores.Add(value)
@@ -58,14 +60,22 @@ Namespace DatabaseServices
                 Dim primeiro As IntPtr = IntPtr.Zero
                 For i As Integer = valores.Count - 1 To 0 Step -1
                     Dim no As IntPtr = Marshal.AllocHGlobal(40)
+                    Dim texto As IntPtr = Marshal.StringToHGlobalUni(CStr(valores(i).Value))
+                    alocados.AddRange({no, texto})
                     Marshal.WriteIntPtr(no, 0, primeiro)
                     Marshal.WriteInt16(no, 8, valores(i).TypeCode)
-                    Marshal.WriteIntPtr(no, 16, Marshal.StringToHGlobalUni(CStr(valores(i).Value)))
+                    Marshal.WriteIntPtr(no, 16, texto)
                     primeiro = no
                 Next
                 Return primeiro
             End Get
         End Property
+
+        ''' <summary>Frees the chains that UnmanagedObject made.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
+            alocados.ForEach(AddressOf Marshal.FreeHGlobal)
+            alocados.Clear()
+        End Sub
     End Class
 
     Public Class Transaction
