@@ -13,16 +13,16 @@ Public Class Form1
     Private appFullName As String
     Private appDirectory As String
     Private appName As String
-    Dim MyApp As String = My.Application.Info.DirectoryPath & "\CheckUpdate.txt"
+    Dim SavedDateFile As String = My.Application.Info.DirectoryPath & "\CheckUpdate.txt"
     Private DateFile As Date
 
     Private Function GetVersionDate(Version As Date) As Boolean
         Dim checkDate As Boolean = False
         Try
-            If File.Exists(MyApp) = True Then
+            If File.Exists(SavedDateFile) = True Then
                 Dim FileDateWr As Date
                 FileDateWr = Version
-                Dim objReader = New StreamReader(MyApp)
+                Dim objReader = New StreamReader(SavedDateFile)
                 Dim FileDateRd As Date
                 FileDateRd = objReader.ReadToEnd
                 objReader.Close()
@@ -128,7 +128,7 @@ Public Class Form1
                         myForm.NomeArquivo = updateServer
                         myForm.LocalSave = My.Application.Info.DirectoryPath & "\" & appName
                         If myForm.Download() Then
-                            Dim objWriter = New StreamWriter(MyApp)
+                            Dim objWriter = New StreamWriter(SavedDateFile)
                             objWriter.WriteLine(DateFile)
                             objWriter.Close()
                         End If
