@@ -20,13 +20,11 @@ Public Class Form1
         Dim checkDate As Boolean = False
         Try
             If File.Exists(SavedDateFile) = True Then
-                Dim FileDateWr As Date
-                FileDateWr = Version
                 Dim objReader = New StreamReader(SavedDateFile)
                 Dim FileDateRd As Date
                 FileDateRd = objReader.ReadToEnd
                 objReader.Close()
-                If FileDateWr > FileDateRd Then
+                If Version > FileDateRd Then
                     checkDate = True
                 End If
             Else
@@ -43,7 +41,7 @@ Public Class Form1
         Dim versao As String = My.Application.Info.DirectoryPath & "\"
         Dim strVecdir As String = LCase(versao.Substring(versao.Length - 12))
         Dim nameDir As String = versao.Substring(0, versao.LastIndexOf("\"))
-        If LCase(strVecdir.Substring(0, (strVecdir.Length) - 2)) = "domuscad16" Then
+        If strVecdir.Substring(0, strVecdir.Length - 2) = "domuscad16" Then
             If LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad16m" Then
                 strVersion = "marceneiro16"
             ElseIf LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad16d" Then
@@ -51,7 +49,7 @@ Public Class Form1
             ElseIf LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad16l" Then
                 strVersion = "light16"
             End If
-        ElseIf LCase(strVecdir.Substring(0, (strVecdir.Length) - 2)) = "domuscad18" Then
+        ElseIf strVecdir.Substring(0, strVecdir.Length - 2) = "domuscad18" Then
             If LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad18m" Then
                 strVersion = "marceneiro18"
             ElseIf LCase(nameDir.Substring(nameDir.LastIndexOf("\"))) = "\domuscad18d" Then
