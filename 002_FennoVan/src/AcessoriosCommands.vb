@@ -102,7 +102,7 @@ Public Class AcessoriosCommands
     ''' AddListaSkp instead of a single category.
     ''' </summary>
     <CommandMethod("ACL2")>
-    Public Sub minhaRotina()
+    Public Sub TodosAcessorios()
         Dim form As New FrmAce
         form.AddListaLocal()
         form.AddListaNuvem()
