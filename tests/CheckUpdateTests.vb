@@ -16,7 +16,7 @@ Public Class CheckUpdateTests
     Private Function Run(edition As String, keys As String) As Boolean
         Dim dir As String = Folder(edition)
         Directory.CreateDirectory(dir)
-        For Each file In Directory.GetFiles(Path.Combine(Root, "001_CheckUpdate", "src", "bin", "Debug", "net48"))
+        For Each file In Directory.GetFiles(Path.Combine(Root, "CheckUpdate", "src", "bin", "Debug", "net48"))
             IO.File.Copy(file, Path.Combine(dir, Path.GetFileName(file)), True)
         Next
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(dir, "CheckUpdate.exe") & """") With {.UseShellExecute = False}
